@@ -174,10 +174,12 @@ Public Class TxtDate
 
                 e.Handled = True
 
-                Me.Text = ""
+                Dim mask1 As String
+                mask1 = ""
                 For indice = 0 To UBound(Me.aMask)
-                    Me.Text = CStr(Me.Text + Me.aMask.GetValue(indice))
+                    mask1 = CStr(mask1 + Me.aMask.GetValue(indice))
                 Next
+                Me.Text = mask1
 
                 Me.SelectionStart = posicion + 1
 
@@ -423,10 +425,12 @@ Final:
             Next
         End If
 
-        Me.Text = ""
+        Dim mask1 As String
+        mask1 = ""
         For indice = 0 To UBound(aMask)
-            Me.Text = CStr(Me.Text + Me.aMask.GetValue(indice))
+            mask1 = CStr(mask1 + Me.aMask.GetValue(indice))
         Next
+        Me.Text = mask1
     End Sub
 
     <Category("Appearance"), DefaultValue(0), Browsable(True), _
