@@ -22,7 +22,6 @@ Public Class TxtDate
         If Mask = "" Then
             Mask = "##&##&####"
             SetMask()
-            Me.Text = tmpMask
 
         End If
 
@@ -125,7 +124,9 @@ Public Class TxtDate
                 ' Finds the separator before the caret's field, then the one before that, and puts
                 ' the caret two past it. The TextBox's own Left then lands on the previous field's
                 ' first slot. With "##&##&####" and the caret at 8, separators 5 and 2 give 4,
-                ' then 3. With no earlier field the caret goes to 0.
+                ' then 3. With no earlier field the caret goes to 0. A caret past the last slot
+                ' starts the scan at that slot.
+                If posicion > UBound(Me.aMskMask) Then posicion = UBound(Me.aMskMask)
                 For i = posicion To 0 Step -1
                     pos = Me.aMskMask.GetValue(i)
                     Select Case pos
@@ -159,7 +160,6 @@ Public Class TxtDate
             ' against the mask.
             Case Keys.Delete
 
-                Me.Text = ""
                 For indice = posicion To UBound(Me.aMask)
                     Dim valorMask As Object
                     valorMask = Me.aMskMask.GetValue(indice)
@@ -568,6 +568,8 @@ Final:
             Me.Text = "Fuck You - Deja de Truchar"
             Me.Enabled = False
         End If
+
+        MyBase.OnTextChanged(e)
     End Sub
 
     Private Sub TxtDate_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Validated
