@@ -248,7 +248,7 @@ Public Class TxtDate
 
                     Select Case Me.aMskMask.GetValue(posicion)
                         Case Is = "#"
-                            If CType(e.KeyChar, Char).IsDigit(e.KeyChar) Then
+                            If Char.IsDigit(e.KeyChar) Then
 
                                 Me.aMask.SetValue(e.KeyChar, posicion)
 
@@ -267,7 +267,7 @@ Public Class TxtDate
                 Case Else
                     Select Case Me.aMskMask.GetValue(posicion)
                         Case Is = "#"
-                            If CType(e.KeyChar, Char).IsDigit(e.KeyChar) Then
+                            If Char.IsDigit(e.KeyChar) Then
                                 Me.aMask.SetValue(e.KeyChar, posicion)
                             Else
                                 ' A non-digit is dropped and posicion lowered so the caret stays
@@ -343,7 +343,7 @@ Fin:
                     If NBuscarValor IsNot Nothing Then
                         otroX = NBuscarValor
                         While otroX.Length < i - inicio
-                            otroX = CStr(0) + otroX
+                            otroX = "0" + otroX
                         End While
                         k = k + 1
                         buscar = buscar + otroX
@@ -367,7 +367,7 @@ Fin:
                     If NBuscarValor IsNot Nothing Then
                         otroX = NBuscarValor
                         While otroX.Length < i + 1 - inicio
-                            otroX = CStr(0) + otroX
+                            otroX = "0" + otroX
                         End While
                         k = k + 1
                         buscar = buscar + otroX
@@ -489,7 +489,7 @@ Final:
                             If NBuscarValor IsNot Nothing Then
                                 otroX = NBuscarValor
                                 While otroX.Length < i - inicio
-                                    otroX = CStr(0) + otroX
+                                    otroX = "0" + otroX
                                 End While
                                 k = k + 1
 
@@ -514,7 +514,7 @@ Final:
                             If NBuscarValor IsNot Nothing Then
                                 otroX = NBuscarValor
                                 While otroX.Length < i + 1 - inicio
-                                    otroX = CStr(0) + otroX
+                                    otroX = "0" + otroX
                                 End While
                                 k = k + 1
                                 buscar = buscar + otroX
