@@ -87,7 +87,7 @@ Public Class TxtDate
     End Sub
 
 
-    Private Sub TxtDate1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub TxtDate_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
 
         Dim posicion As Object = Me.SelectionStart
         Select Case e.KeyCode
@@ -118,9 +118,9 @@ Public Class TxtDate
                 Dim moverok As Boolean
                 moverok = False
 
-                Dim pos As Object
+                Dim valorMask As Object
                 Dim i As Long
-                Dim condmm As Object
+                Dim condicion As Object
                 ' Finds the separator before the caret's field, then the one before that, and puts
                 ' the caret two past it. The TextBox's own Left then lands on the previous field's
                 ' first slot. With "##&##&####" and the caret at 8, separators 5 and 2 give 4,
@@ -128,14 +128,14 @@ Public Class TxtDate
                 ' starts the scan at that slot.
                 If posicion > UBound(Me.aMskMask) Then posicion = UBound(Me.aMskMask)
                 For i = posicion To 0 Step -1
-                    pos = Me.aMskMask.GetValue(i)
-                    Select Case pos
+                    valorMask = Me.aMskMask.GetValue(i)
+                    Select Case valorMask
                         Case Is = "&"
                             i = i - 1
 
                             Do While i >= 0
-                                condmm = Me.aMskMask.GetValue(i)
-                                Select Case condmm
+                                condicion = Me.aMskMask.GetValue(i)
+                                Select Case condicion
                                     Case Is = "&"
                                         moverok = True
                                         posicion = i + 2
@@ -194,7 +194,7 @@ Public Class TxtDate
 
     End Sub
 
-    Private Sub TxtDate1_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
+    Private Sub TxtDate_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
         Dim posicion As Object
 
         posicion = Me.SelectionStart
@@ -381,7 +381,7 @@ Final:
         ' Val yields a Double, so leading zeros of the first field are dropped, and above 15
         ' significant digits the value is rounded. "5 /03/2024" pads to "05032024" and ends as
         ' "5032024" with level 3. This assignment runs the Cuenta setter, which only stores a Long
-        ' in ValorNivel.
+        ' in ValorCuenta.
         Cuenta = CStr(Val(buscar))
         NivelCuenta = k
 
@@ -443,7 +443,7 @@ Final:
         End Set
     End Property
 
-    Dim ValorNivel As Long = 0
+    Dim ValorCuenta As Long = 0
     Dim NumNivel As Long = 0
 
     <Browsable(True), Localizable(True), DefaultValue(0), _
@@ -534,7 +534,7 @@ Final:
 
 
         Set(ByVal Value As String)
-            Me.ValorNivel = CType(Value, Long)
+            Me.ValorCuenta = CType(Value, Long)
         End Set
 
     End Property
